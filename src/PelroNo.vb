@@ -209,6 +209,7 @@ Public Class PelroNo
             strCustCode = WsHelper.GetWSHeader4PrintNew(Con, ParamTable, "BillHeaderTotal")
             CreditNoteExists = "2.1"
 
+            ParamTable = New Hashtable
             ParamTable.Add("BillDate", Print_TransactionDate)
             ParamTable.Add("BSeries", Print_TransactionSeries)
             ParamTable.Add("BNumber", Print_TransactionNumber)
