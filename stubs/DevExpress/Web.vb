@@ -44,27 +44,27 @@ Namespace DevExpress.XtraReports.Web
         Private Sub RenderBands(Of T As Band)(ByVal writer As HtmlTextWriter, ByVal row As DataRow)
             For Each band In Report.Bands.OfType(Of T)()
                 writer.Write("<div class=""{0}"">", band.GetType().Name)
-                RenderChildren(writer, band, row)
+                RenderReportControls(writer, band, row)
                 writer.Write("</div>")
             Next
         End Sub
 
-        Private Sub RenderChildren(ByVal writer As HtmlTextWriter, ByVal control As XRControl, ByVal row As DataRow)
+        Private Sub RenderReportControls(ByVal writer As HtmlTextWriter, ByVal control As XRControl, ByVal row As DataRow)
             For Each child In control.Controls
-                RenderControl(writer, child, row)
+                RenderReportControl(writer, child, row)
             Next
         End Sub
 
         ' A table prints as a table; a control that holds others prints those instead of its own
         ' text; a picture box prints its image.
-        Private Sub RenderControl(ByVal writer As HtmlTextWriter, ByVal control As XRControl, ByVal row As DataRow)
+        Private Sub RenderReportControl(ByVal writer As HtmlTextWriter, ByVal control As XRControl, ByVal row As DataRow)
             If TypeOf control Is XRTable Then
                 writer.Write("<table>")
                 For Each tableRow In DirectCast(control, XRTable).Rows
                     writer.Write("<tr>")
                     For Each cell In tableRow.Cells
                         writer.Write("<td>")
-                        RenderControl(writer, cell, row)
+                        RenderReportControl(writer, cell, row)
                         writer.Write("</td>")
                     Next
                     writer.Write("</tr>")
@@ -73,7 +73,7 @@ Namespace DevExpress.XtraReports.Web
             ElseIf TypeOf control Is XRPictureBox Then
                 writer.Write("<img src=""{0}"" />", HttpUtility.HtmlAttributeEncode(DirectCast(control, XRPictureBox).ImageUrl))
             ElseIf control.Controls.Count > 0 Then
-                RenderChildren(writer, control, row)
+                RenderReportControls(writer, control, row)
             Else
                 writer.Write("<div>{0}</div>", HttpUtility.HtmlEncode(BoundText(control, row)).Replace(vbCrLf, "<br />").Replace(vbLf, "<br />"))
             End If
