@@ -1,6 +1,5 @@
 Imports System.Data.Common
 Imports System.Globalization
-Imports System.Text
 Imports System.Xml
 Imports Fennoren.Web.Help
 

@@ -1,6 +1,5 @@
 ' Stand-in for DevExpress XtraReports: the report, its bands and controls. What is set is held
 ' and can be read back; ReportViewer (Web.vb) renders it.
-Imports System.Collections.Generic
 Imports System.ComponentModel
 Imports System.Drawing
 Imports DevExpress.XtraPrinting

@@ -1,11 +1,6 @@
 ' Stand-in for DevExpress XtraReports: the web viewer and toolbar. The viewer renders its report
 ' as plain HTML, the bands in the order that a page prints them.
-Imports System.Data
 Imports System.Drawing
-Imports System.Linq
-Imports System.Web
-Imports System.Web.UI
-Imports System.Web.UI.WebControls
 Imports DevExpress.XtraReports.UI
 
 Namespace DevExpress.XtraReports.Web
