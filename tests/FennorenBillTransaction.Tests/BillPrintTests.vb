@@ -1,6 +1,5 @@
 Imports System.Drawing
 Imports Fennoren.Web.Help
-Imports Npgsql
 Imports Xunit
 
 ' Prints bills of store 1 from the database that scripts/test.sh starts and loads.
@@ -14,10 +13,7 @@ Public Class BillPrintTests
     Private Shared Sub Execute(ByVal sql As String, ParamArray ByVal values() As Object)
         Using con = Helper.GetConnection()
             con.Open()
-            Using cmd As New NpgsqlCommand(sql, con)
-                For i As Integer = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("p" & i, values(i))
-                Next
+            Using cmd = Helper.CreateCommand(con, Nothing, sql, values)
                 cmd.ExecuteNonQuery()
             End Using
         End Using
