@@ -112,7 +112,7 @@ Public Class PelroNo
     ''' <summary>
     ''' This method builds and fills RWSBillPrint from the bill XML and the store and customer
     ''' details, then returns it. Any exception is caught, its message is kept in CheckYN, and the
-    ''' function then returns Nothing, so callers must check for Nothing.
+    ''' function then throws an ApplicationException with that message to the caller.
     ''' </summary>
     Public Function CreatePrint() As Object Implements Fennoren.Shopaid.Interfaces.IBillPrint.CreatePrint
         Dim BillDataTable As DataTable
@@ -232,7 +232,7 @@ Public Class PelroNo
 
             Dim xmld As XmlDocument
             ' The header text must contain <BillInfo>. Otherwise xmld stays Nothing, the next line
-            ' throws, and the Catch makes the function return Nothing.
+            ' throws, and the Catch passes the error on to the caller.
             If BillNo.Contains("<BillInfo>") Then
                 xmld = New XmlDocument
                 xmld.LoadXml(BillNo)
@@ -241,7 +241,7 @@ Public Class PelroNo
 
             Dim xmldCust As XmlDocument
             ' The header-total text has the same requirement: it must contain <BillInfo>, or the
-            ' print returns Nothing.
+            ' print fails.
             If strCustCode.Contains("<BillInfo>") Then
                 xmldCust = New XmlDocument
                 xmldCust.LoadXml(strCustCode)
@@ -1071,6 +1071,7 @@ Public Class PelroNo
         Catch ex As Exception
 
             CheckYN = ex.Message
+            Throw New ApplicationException(CheckYN, ex)
 
         Finally
 

@@ -2,7 +2,7 @@ Namespace Global.Fennoren.Shopaid.Interfaces
 
     ''' <summary>
     ''' A bill print: the caller sets the bill's store, date, series and number, then CreatePrint
-    ''' returns the filled report, or Nothing when the print fails.
+    ''' returns the filled report, or throws when the print fails.
     ''' </summary>
     Public Interface IBillPrint
         Property StoreCode() As Integer

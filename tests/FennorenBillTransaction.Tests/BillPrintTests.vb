@@ -90,9 +90,9 @@ Public Class BillPrintTests
     End Sub
 
     <Fact>
-    Public Sub ABillThatIsNotThereGivesNothing()
-        Assert.Null(Print(999))
-        Assert.Null(Print(163, "2017-02-17"))
+    Public Sub ABillThatIsNotThereThrows()
+        Assert.Throws(Of ApplicationException)(Function() Print(999))
+        Assert.Throws(Of ApplicationException)(Function() Print(163, "2017-02-17"))
     End Sub
 
     <Fact>
