@@ -115,43 +115,27 @@ Public Class PelroNo
     ''' function then throws an ApplicationException with that message to the caller.
     ''' </summary>
     Public Function CreatePrint() As Object Implements Fennoren.Shopaid.Interfaces.IBillPrint.CreatePrint
-        Dim BillDataTable As DataTable
         Dim intCount As Integer
         Dim ItemsTotalAmount As Double
         Dim SizeDesc As String
 
-        Dim CstNoText As String
-        Dim TNVATText As String
-        Dim QtyAmount As String
-        Dim Remarks As String
         Dim ExportDisc As String
 
         Dim BillNo As String
-        Dim BillDate As String
-        Dim CardNo As String
 
         Dim TotalLotQty As Double
 
         Dim strPricePrecision As String
         Dim PricePrecision As String
 
-        Dim pos As Integer
         Dim arrAlternateProductCodes() As String
         Dim arrAlternateProduct() As String
-        Dim arrTotalQuantity() As String
-        Dim arrTotalQuantity_Inc() As String
-        Dim arrTotalAmount() As String
-        Dim arrTotalAmount_Inc() As String
 
         Dim sr As StringReader
         Dim srDetails As StringReader
         Dim tDs As DataSet
         Dim ds As DataSet
-        Dim FirstLevel As String
-        Dim SecondLevel As String
-        Dim ThirdLevel As String
         Dim CreditNoteExists As String = "1"
-        Dim str As New System.Text.StringBuilder
         Dim strStoreCode As String
         Dim XmlSource As XmlNode
         Dim StoreDetails As String
@@ -162,16 +146,12 @@ Public Class PelroNo
         Dim CustStoreDetails As String
         Dim CustStoreDetailsDoc As XmlDocument
         Dim CustStoreDetailsNode As XmlNode
-        Dim CustNewAddress As StringBuilder
         Dim CustNewAddress1 As New System.Text.StringBuilder
         Dim strCustCode As String
         Dim CheckYN As String = "1"
         Dim GrandTot As Double = 0
         Dim SubTotal3 As Double = 0
         Dim TNVAT As Double = 0
-
-        Dim AmountorPayReceiptAmount As String
-        Dim Transactiondt As Boolean
 
         Try
             Con = Fennoren.Web.Help.Helper.GetConnection()
@@ -633,7 +613,6 @@ Public Class PelroNo
                 End If
             End If
 
-            Dim DiscValues As String = ""
             ' The logo path uses the client name with ampersands and spaces removed, so the logo
             ' folder must be named the same way.
             RWSBillPrint.XrPictureBox2.ImageUrl = "/shopaid/logo/" & Setup.GetClientName(Con).Replace("&", "").Replace(" ", "") & "/GALVONEXLogo4WS.jpg"
@@ -670,7 +649,6 @@ Public Class PelroNo
                 Dim Amt As Double = productrow.Item("Amount")
 
                 Dim strsize1 As String = ""
-                Dim strsize6 As String = ""
                 Dim Styleno As String = ""
                 Dim sizear6 As String = ""
                 Dim dr As DataRow
