@@ -29,13 +29,8 @@ Public Class PelroNo
     Dim Print_Type As String
     Dim Print_FilePath As String
     Dim Print_Mode As String
-    Dim PrintResult As String = "1"
-    Dim Print_ImagePath As String
 
     Dim Con As Common.DbConnection
-    Dim Cmd As Common.DbCommand
-    Dim ParentFolderName As String
-    Dim ParamTable As Hashtable
     Dim RWSBillPrint As RWSBillPrint4MirevioGALVONEX
     Property StoreCode() As Integer Implements Fennoren.Shopaid.Interfaces.IBillPrint.StoreCode
         Get
