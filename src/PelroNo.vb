@@ -106,32 +106,32 @@ Public Class PelroNo
 
     ''' <summary>
     ''' This method builds and fills RWSBillPrint from the bill XML and the store and customer
-    ''' details, then returns it. Any exception is caught, its message is kept in CheckYN, and the
-    ''' function then throws an ApplicationException with that message to the caller.
+    ''' details, then returns it. Any exception is caught, its message is kept in ErrorMessage,
+    ''' and the function then throws an ApplicationException with that message to the caller.
     ''' </summary>
     Public Function CreatePrint() As Object Implements Fennoren.Shopaid.Interfaces.IBillPrint.CreatePrint
         Dim intCount As Integer
-        Dim ItemsTotalAmount As Double
+        Dim TotalCenVAT As Double
         Dim SizeDesc As String
 
-        Dim ExportDisc As String
+        Dim DetailsXml As String
 
-        Dim BillNo As String
+        Dim HeaderXml As String
 
-        Dim TotalLotQty As Double
+        Dim TotalAccessableValue As Double
 
         Dim strPricePrecision As String
         Dim PricePrecision As String
 
-        Dim arrAlternateProductCodes() As String
-        Dim arrAlternateProduct() As String
+        Dim QtyParts() As String
+        Dim AmtParts() As String
 
         Dim sr As StringReader
         Dim srDetails As StringReader
         Dim tDs As DataSet
         Dim ds As DataSet
-        Dim CreditNoteExists As String = "1"
-        Dim strStoreCode As String
+        Dim PrintStage As String = "1"
+        Dim StoreCityName As String
         Dim XmlSource As XmlNode
         Dim StoreDetails As String
         Dim StoreDetailsDoc As XmlDocument
@@ -141,9 +141,9 @@ Public Class PelroNo
         Dim CustStoreDetails As String
         Dim CustStoreDetailsDoc As XmlDocument
         Dim CustStoreDetailsNode As XmlNode
-        Dim CustNewAddress1 As New System.Text.StringBuilder
-        Dim strCustCode As String
-        Dim CheckYN As String = "1"
+        Dim CustNewAddress As New System.Text.StringBuilder
+        Dim HeaderTotalXml As String
+        Dim ErrorMessage As String = "1"
         Dim GrandTot As Double = 0
         Dim SubTotal3 As Double = 0
         Dim TNVAT As Double = 0
@@ -170,8 +170,8 @@ Public Class PelroNo
             ParamTable.Add("SCode", Print_StoreCode)
             ParamTable.Add("Mode", "Header")
             ' The "Header" result feeds the Header table and the BillInfo/BillHeader node.
-            BillNo = WsHelper.GetWSHeader4PrintNew(Con, ParamTable, "Header")
-            CreditNoteExists = "2"
+            HeaderXml = WsHelper.GetWSHeader4PrintNew(Con, ParamTable, "Header")
+            PrintStage = "2"
 
             ParamTable = New Hashtable
             ParamTable.Add("BillDate", Print_TransactionDate)
@@ -181,49 +181,49 @@ Public Class PelroNo
             ParamTable.Add("Mode", "HeaderTotal")
             ' The "BillHeaderTotal" result supplies the customer code, totals, tax, discount and
             ' transport fields used below.
-            strCustCode = WsHelper.GetWSHeader4PrintNew(Con, ParamTable, "BillHeaderTotal")
-            CreditNoteExists = "2.1"
+            HeaderTotalXml = WsHelper.GetWSHeader4PrintNew(Con, ParamTable, "BillHeaderTotal")
+            PrintStage = "2.1"
 
             ParamTable = New Hashtable
             ParamTable.Add("BillDate", Print_TransactionDate)
             ParamTable.Add("BSeries", Print_TransactionSeries)
             ParamTable.Add("BNumber", Print_TransactionNumber)
             ParamTable.Add("SCode", Print_StoreCode)
-            ExportDisc = WsHelper.GetWSalesDetail4Print(Con, ParamTable)
+            DetailsXml = WsHelper.GetWSalesDetail4Print(Con, ParamTable)
 
-            CreditNoteExists = "3"
-            sr = New StringReader(BillNo)
+            PrintStage = "3"
+            sr = New StringReader(HeaderXml)
             tDs = New DataSet
             tDs.ReadXml(sr)
             ' The table is renamed to a fixed name whatever element name ReadXml produced.
             tDs.Tables(0).TableName = "Header"
 
-            srDetails = New StringReader(ExportDisc)
+            srDetails = New StringReader(DetailsXml)
             ds = New DataSet
             ds.ReadXml(srDetails)
             ' This is the line items table that the product loop below walks.
             ds.Tables(0).TableName = "Products"
-            CreditNoteExists = "4"
+            PrintStage = "4"
 
             Dim xmld As XmlDocument
             ' The header text must contain <BillInfo>. Otherwise xmld stays Nothing, the next line
             ' throws, and the Catch passes the error on to the caller.
-            If BillNo.Contains("<BillInfo>") Then
+            If HeaderXml.Contains("<BillInfo>") Then
                 xmld = New XmlDocument
-                xmld.LoadXml(BillNo)
+                xmld.LoadXml(HeaderXml)
             End If
             XmlSource = xmld.DocumentElement.SelectSingleNode("//BillInfo/BillHeader")
 
             Dim xmldCust As XmlDocument
             ' The header-total text has the same requirement: it must contain <BillInfo>, or the
             ' print fails.
-            If strCustCode.Contains("<BillInfo>") Then
+            If HeaderTotalXml.Contains("<BillInfo>") Then
                 xmldCust = New XmlDocument
-                xmldCust.LoadXml(strCustCode)
+                xmldCust.LoadXml(HeaderTotalXml)
             End If
             CustXmlSource = xmldCust.DocumentElement.SelectSingleNode("//BillInfo/BillHeaderTotal")
 
-            CreditNoteExists = "5"
+            PrintStage = "5"
             StoreDetails = GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", Print_StoreCode)
             ' Any result without a <StoreDetails> element is treated as error text and thrown with
             ' the procedure name attached.
@@ -235,7 +235,7 @@ Public Class PelroNo
             End If
 
             StoreDetailsNode = StoreDetailsDoc.SelectSingleNode("//StoreDetails/Store")
-            strStoreCode = StoreDetailsNode.Attributes("CityName").Value
+            StoreCityName = StoreDetailsNode.Attributes("CityName").Value
             If Not StoreDetailsNode.Attributes("StoreBrandName").Value Is Nothing AndAlso Not StoreDetailsNode.Attributes("Address1").Value Is Nothing Then
                 ' When the brand name equals Address1, it is printed once as the brand name and
                 ' not repeated as an address line.
@@ -349,7 +349,7 @@ Public Class PelroNo
             End If
             RWSBillPrint.lblCurrentCustDetails1.Text = NewAddress.ToString
 
-            CreditNoteExists = "CustomerStoreDetail"
+            PrintStage = "CustomerStoreDetail"
             ' The customer code comes from the header-total XML, so that document must be loaded
             ' before this call.
             CustStoreDetails = GetResult4StoredProcedure("ssp_GetCustomerDetails4PrintOut", CustXmlSource.Attributes("CustomerCode").Value)
@@ -370,19 +370,19 @@ Public Class PelroNo
                 If CustStoreDetailsNode.Attributes("CustomerName").Value = CustStoreDetailsNode.Attributes("CAAddress1").Value Then
                     If CustStoreDetailsNode.Attributes("CustomerName").Value <> "" Then
 
-                        CustNewAddress1.Append("M/s. " + CustStoreDetailsNode.Attributes("CustomerName").Value + vbCr + vbLf)
+                        CustNewAddress.Append("M/s. " + CustStoreDetailsNode.Attributes("CustomerName").Value + vbCr + vbLf)
 
                     End If
                 Else
                     If CustStoreDetailsNode.Attributes("CustomerName").Value <> "" Then
 
-                        CustNewAddress1.Append("M/s. " + CustStoreDetailsNode.Attributes("CustomerName").Value + vbCr + vbLf)
+                        CustNewAddress.Append("M/s. " + CustStoreDetailsNode.Attributes("CustomerName").Value + vbCr + vbLf)
 
                     End If
 
                     If CustStoreDetailsNode.Attributes("CAAddress1").Value <> "" Then
 
-                        CustNewAddress1.Append(CustStoreDetailsNode.Attributes("CAAddress1").Value + vbCr + vbLf)
+                        CustNewAddress.Append(CustStoreDetailsNode.Attributes("CAAddress1").Value + vbCr + vbLf)
 
                     End If
                 End If
@@ -391,12 +391,12 @@ Public Class PelroNo
 
             If Not CustStoreDetailsNode.Attributes("CAAddress2").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CAAddress2").Value <> "" Then
-                    CustNewAddress1.Append(CustStoreDetailsNode.Attributes("CAAddress2").Value + "," + vbCr + vbLf)
+                    CustNewAddress.Append(CustStoreDetailsNode.Attributes("CAAddress2").Value + "," + vbCr + vbLf)
                 End If
             End If
             If Not CustStoreDetailsNode.Attributes("CAAddress3").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CAAddress3").Value <> "" Then
-                    CustNewAddress1.Append(CustStoreDetailsNode.Attributes("CAAddress3").Value + "," + vbCr + vbLf)
+                    CustNewAddress.Append(CustStoreDetailsNode.Attributes("CAAddress3").Value + "," + vbCr + vbLf)
                 End If
 
             End If
@@ -404,32 +404,32 @@ Public Class PelroNo
             If Not CustStoreDetailsNode.Attributes("CAPinCode").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CAPinCode").Value <> "" Then
                     ' The city is printed only together with a pin code.
-                    CustNewAddress1.Append(CustStoreDetailsNode.Attributes("CACityName").Value + " - " + CustStoreDetailsNode.Attributes("CAPinCode").Value + "." + vbCr + vbLf)
+                    CustNewAddress.Append(CustStoreDetailsNode.Attributes("CACityName").Value + " - " + CustStoreDetailsNode.Attributes("CAPinCode").Value + "." + vbCr + vbLf)
                 End If
             End If
             If Not CustStoreDetailsNode.Attributes("CALandLine").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CALandLine").Value <> "" Then
-                    CustNewAddress1.Append("Phone : " + CustStoreDetailsNode.Attributes("CALandLine").Value + vbCr + vbLf)
+                    CustNewAddress.Append("Phone : " + CustStoreDetailsNode.Attributes("CALandLine").Value + vbCr + vbLf)
                 End If
             End If
             If Not CustStoreDetailsNode.Attributes("CAMobile").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CAMobile").Value <> "" Then
-                    CustNewAddress1.Append("Mobile : " + CustStoreDetailsNode.Attributes("CAMobile").Value + vbCr + vbLf)
+                    CustNewAddress.Append("Mobile : " + CustStoreDetailsNode.Attributes("CAMobile").Value + vbCr + vbLf)
                 End If
             End If
             If Not CustStoreDetailsNode.Attributes("TINNumber").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("TINNumber").Value <> "" Then
-                    CustNewAddress1.Append("Tin : " + CustStoreDetailsNode.Attributes("TINNumber").Value + vbCr + vbLf)
+                    CustNewAddress.Append("Tin : " + CustStoreDetailsNode.Attributes("TINNumber").Value + vbCr + vbLf)
                 End If
             End If
             If Not CustStoreDetailsNode.Attributes("CSTNumber").Value Is Nothing Then
                 If CustStoreDetailsNode.Attributes("CSTNumber").Value <> "" Then
-                    CustNewAddress1.Append("CST : " + CustStoreDetailsNode.Attributes("CSTNumber").Value + vbCr + vbLf)
+                    CustNewAddress.Append("CST : " + CustStoreDetailsNode.Attributes("CSTNumber").Value + vbCr + vbLf)
                 End If
             End If
-            RWSBillPrint.lblSupplierAddress.Text = CustNewAddress1.ToString
+            RWSBillPrint.lblSupplierAddress.Text = CustNewAddress.ToString
 
-            CreditNoteExists = "TransactionValidity"
+            PrintStage = "TransactionValidity"
             ' A TransactionValidity of 1 turns the report text red. The watermark is drawn only
             ' when option 118 returns 1, and option 119 supplies its text; empty text means no
             ' watermark.
@@ -452,7 +452,7 @@ Public Class PelroNo
             If Not Mode = "" Then
                 RWSBillPrint.CellBillType.Text = Mode
             End If
-            CreditNoteExists = "BillSeries"
+            PrintStage = "BillSeries"
 
 
             ' The invoice number is shown as series/number, for example "A/125".
@@ -566,11 +566,11 @@ Public Class PelroNo
             End If
 
 
-            For Each TNVATrow In tDs.Tables(0).Rows
-                TotalLotQty = TotalLotQty + TNVATrow.Item("AccessableValue")
+            For Each HeaderRow In tDs.Tables(0).Rows
+                TotalAccessableValue = TotalAccessableValue + HeaderRow.Item("AccessableValue")
             Next
-            For Each TNVATrow In tDs.Tables(0).Rows
-                ItemsTotalAmount = ItemsTotalAmount + TNVATrow.Item("CenVAT")
+            For Each HeaderRow In tDs.Tables(0).Rows
+                TotalCenVAT = TotalCenVAT + HeaderRow.Item("CenVAT")
             Next
 
             If Not CustXmlSource.Attributes.GetNamedItem("TaxDescription") Is Nothing Then
@@ -612,7 +612,7 @@ Public Class PelroNo
             ' folder must be named the same way.
             RWSBillPrint.XrPictureBox2.ImageUrl = "/shopaid/logo/" & Setup.GetClientName(Con).Replace("&", "").Replace(" ", "") & "/GALVONEXLogo4WS.jpg"
 
-            CreditNoteExists = "Products"
+            PrintStage = "Products"
             Dim datatbl As DataTable
 
             datatbl = New DataTable
@@ -643,9 +643,9 @@ Public Class PelroNo
                 Dim Quantity As Double = productrow.Item("Quantity")
                 Dim Amt As Double = productrow.Item("Amount")
 
-                Dim strsize1 As String = ""
-                Dim Styleno As String = ""
-                Dim sizear6 As String = ""
+                Dim QtyCell As String = ""
+                Dim QtyRight As String = ""
+                Dim AmtRight As String = ""
                 Dim dr As DataRow
                 Dim dr1 As DataRow
 
@@ -665,206 +665,206 @@ Public Class PelroNo
 
                         ' A null cell reads as 0. A plain number splits into a single part, so the
                         ' missing right half is taken as 0.
-                        strsize1 = IIf(Not datatbl.Rows(RowIndx).Item("Size2") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size2"), 0)
+                        QtyCell = IIf(Not datatbl.Rows(RowIndx).Item("Size2") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size2"), 0)
 
-                        arrAlternateProductCodes = strsize1.Split("/")
-                        sizear6 = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size2") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size2"), 0)
+                        QtyParts = QtyCell.Split("/")
+                        AmtRight = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size2") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size2"), 0)
 
-                        arrAlternateProduct = sizear6.Split("/")
-                        If arrAlternateProductCodes.Count = 1 Then
-                            Styleno = 0
+                        AmtParts = AmtRight.Split("/")
+                        If QtyParts.Count = 1 Then
+                            QtyRight = 0
                         Else
-                            Styleno = arrAlternateProductCodes(1)
+                            QtyRight = QtyParts(1)
                         End If
-                        If arrAlternateProduct.Count = 1 Then
-                            sizear6 = 0
+                        If AmtParts.Count = 1 Then
+                            AmtRight = 0
                         Else
-                            sizear6 = arrAlternateProduct(1)
+                            AmtRight = AmtParts(1)
                         End If
                         If SizeDesc = "80" Or SizeDesc = "40" Then
-                            If CDbl(Styleno) = 0 Then
-                                Styleno = "/0"
+                            If CDbl(QtyRight) = 0 Then
+                                QtyRight = "/0"
                             Else
-                                Styleno = "/" & Styleno
+                                QtyRight = "/" & QtyRight
 
                             End If
                             ' Quantity is added to the left half. With Option Strict Off, a string
                             ' plus a Double is numeric addition, and it happens before & joins the
                             ' right half back on. Example: "3/2" plus 4 more of size 40 gives
                             ' "7/2".
-                            datatbl.Rows(RowIndx).Item("Size2") = arrAlternateProductCodes(0) + Quantity & Styleno
-                            If CDbl(sizear6) = 0 Then
-                                sizear6 = "/0"
+                            datatbl.Rows(RowIndx).Item("Size2") = QtyParts(0) + Quantity & QtyRight
+                            If CDbl(AmtRight) = 0 Then
+                                AmtRight = "/0"
                             Else
-                                sizear6 = "/" & sizear6
+                                AmtRight = "/" & AmtRight
                             End If
                             ' The amount row keeps the latest unit price for the size, not a sum.
                             ' The right half is carried over unchanged.
-                            datatbl.Rows(RowIndx + 1).Item("Size2") = Amt & sizear6
+                            datatbl.Rows(RowIndx + 1).Item("Size2") = Amt & AmtRight
                         ElseIf SizeDesc = "110" Or SizeDesc = "30" Then
-                            If arrAlternateProductCodes(0) = "" Then
-                                arrAlternateProductCodes(0) = "0" & "/"
+                            If QtyParts(0) = "" Then
+                                QtyParts(0) = "0" & "/"
                             Else
-                                arrAlternateProductCodes(0) = arrAlternateProductCodes(0) & "/"
+                                QtyParts(0) = QtyParts(0) & "/"
                             End If
                             ' The left half is kept as text and the quantity is added to the right
                             ' half. Example: "3/2" plus 5 more of size 30 gives "3/7".
-                            datatbl.Rows(RowIndx).Item("Size2") = arrAlternateProductCodes(0) & CDbl(Styleno) + Quantity
-                            If arrAlternateProduct(0) = "" Then
-                                arrAlternateProduct(0) = "0" & "/"
+                            datatbl.Rows(RowIndx).Item("Size2") = QtyParts(0) & CDbl(QtyRight) + Quantity
+                            If AmtParts(0) = "" Then
+                                AmtParts(0) = "0" & "/"
                             Else
-                                arrAlternateProduct(0) = arrAlternateProduct(0) & "/"
+                                AmtParts(0) = AmtParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size2") = arrAlternateProduct(0) & Amt
+                            datatbl.Rows(RowIndx + 1).Item("Size2") = AmtParts(0) & Amt
                         Else
                             ' A size with no partner in this column, such as M, is stored as a
                             ' plain running total with no slash.
-                            datatbl.Rows(RowIndx).Item("Size2") = arrAlternateProductCodes(0) + Quantity
+                            datatbl.Rows(RowIndx).Item("Size2") = QtyParts(0) + Quantity
                             datatbl.Rows(RowIndx + 1).Item("Size2") = Amt
                         End If
 
                     ElseIf SizeDesc = "42" Or SizeDesc = "32" Or SizeDesc = "85" Or SizeDesc = "L" Then
                         ' Size3 holds 42 or 85 on the left and 32 or L on the right. Unlike Size2,
                         ' it has no plain single-size entry.
-                        strsize1 = IIf(Not datatbl.Rows(RowIndx).Item("Size3") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size3"), 0)
-                        arrAlternateProductCodes = strsize1.Split("/")
-                        sizear6 = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size3") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size3"), 0)
+                        QtyCell = IIf(Not datatbl.Rows(RowIndx).Item("Size3") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size3"), 0)
+                        QtyParts = QtyCell.Split("/")
+                        AmtRight = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size3") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size3"), 0)
 
-                        arrAlternateProduct = sizear6.Split("/")
-                        If arrAlternateProductCodes.Count = 1 Then
-                            Styleno = 0
+                        AmtParts = AmtRight.Split("/")
+                        If QtyParts.Count = 1 Then
+                            QtyRight = 0
                         Else
-                            Styleno = arrAlternateProductCodes(1)
+                            QtyRight = QtyParts(1)
                         End If
-                        If arrAlternateProduct.Count = 1 Then
-                            sizear6 = 0
+                        If AmtParts.Count = 1 Then
+                            AmtRight = 0
                         Else
-                            sizear6 = arrAlternateProduct(1)
+                            AmtRight = AmtParts(1)
                         End If
 
                         If SizeDesc = "42" Or SizeDesc = "85" Then
-                            If CDbl(Styleno) = 0 Then
-                                Styleno = "/0"
+                            If CDbl(QtyRight) = 0 Then
+                                QtyRight = "/0"
                             Else
-                                Styleno = "/" & Styleno
+                                QtyRight = "/" & QtyRight
                             End If
-                            datatbl.Rows(RowIndx).Item("Size3") = arrAlternateProductCodes(0) + Quantity & Styleno
-                            If CDbl(sizear6) = 0 Then
-                                sizear6 = "/0"
+                            datatbl.Rows(RowIndx).Item("Size3") = QtyParts(0) + Quantity & QtyRight
+                            If CDbl(AmtRight) = 0 Then
+                                AmtRight = "/0"
                             Else
-                                sizear6 = "/" & sizear6
+                                AmtRight = "/" & AmtRight
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size3") = Amt & sizear6
+                            datatbl.Rows(RowIndx + 1).Item("Size3") = Amt & AmtRight
 
                         Else
-                            If arrAlternateProductCodes(0) = "" Then
-                                arrAlternateProductCodes(0) = "0" & "/"
+                            If QtyParts(0) = "" Then
+                                QtyParts(0) = "0" & "/"
                             Else
-                                arrAlternateProductCodes(0) = arrAlternateProductCodes(0) & "/"
+                                QtyParts(0) = QtyParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx).Item("Size3") = arrAlternateProductCodes(0) & CDbl(Styleno) + Quantity
-                            If arrAlternateProduct(0) = "" Then
-                                arrAlternateProduct(0) = "0" & "/"
+                            datatbl.Rows(RowIndx).Item("Size3") = QtyParts(0) & CDbl(QtyRight) + Quantity
+                            If AmtParts(0) = "" Then
+                                AmtParts(0) = "0" & "/"
                             Else
-                                arrAlternateProduct(0) = arrAlternateProduct(0) & "/"
+                                AmtParts(0) = AmtParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size3") = arrAlternateProduct(0) & Amt
+                            datatbl.Rows(RowIndx + 1).Item("Size3") = AmtParts(0) & Amt
 
                         End If
 
                     ElseIf SizeDesc = "44" Or SizeDesc = "34" Or SizeDesc = "90" Or SizeDesc = "XL" Then
                         ' Size4 holds 44 or 90 on the left and 34 or XL on the right.
-                        strsize1 = IIf(Not datatbl.Rows(RowIndx).Item("Size4") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size4"), 0)
+                        QtyCell = IIf(Not datatbl.Rows(RowIndx).Item("Size4") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size4"), 0)
 
-                        arrAlternateProductCodes = strsize1.Split("/")
-                        sizear6 = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size4") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size4"), 0)
+                        QtyParts = QtyCell.Split("/")
+                        AmtRight = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size4") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size4"), 0)
 
-                        arrAlternateProduct = sizear6.Split("/")
+                        AmtParts = AmtRight.Split("/")
 
-                        If arrAlternateProductCodes.Count = 1 Then
-                            Styleno = 0
+                        If QtyParts.Count = 1 Then
+                            QtyRight = 0
                         Else
-                            Styleno = arrAlternateProductCodes(1)
+                            QtyRight = QtyParts(1)
                         End If
-                        If arrAlternateProduct.Count = 1 Then
-                            sizear6 = 0
+                        If AmtParts.Count = 1 Then
+                            AmtRight = 0
                         Else
-                            sizear6 = arrAlternateProduct(1)
+                            AmtRight = AmtParts(1)
                         End If
                         If SizeDesc = "44" Or SizeDesc = "90" Then
-                            If CDbl(Styleno) = 0 Then
-                                Styleno = "/0"
+                            If CDbl(QtyRight) = 0 Then
+                                QtyRight = "/0"
                             Else
-                                Styleno = "/" & Styleno
+                                QtyRight = "/" & QtyRight
 
                             End If
-                            datatbl.Rows(RowIndx).Item("Size4") = arrAlternateProductCodes(0) + Quantity & Styleno
-                            If CDbl(sizear6) = 0 Then
-                                sizear6 = "/0"
+                            datatbl.Rows(RowIndx).Item("Size4") = QtyParts(0) + Quantity & QtyRight
+                            If CDbl(AmtRight) = 0 Then
+                                AmtRight = "/0"
                             Else
-                                sizear6 = "/" & sizear6
+                                AmtRight = "/" & AmtRight
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size4") = Amt & sizear6
+                            datatbl.Rows(RowIndx + 1).Item("Size4") = Amt & AmtRight
                         Else
-                            If arrAlternateProductCodes(0) = "" Then
-                                arrAlternateProductCodes(0) = "0" & "/"
+                            If QtyParts(0) = "" Then
+                                QtyParts(0) = "0" & "/"
                             Else
-                                arrAlternateProductCodes(0) = arrAlternateProductCodes(0) & "/"
+                                QtyParts(0) = QtyParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx).Item("Size4") = arrAlternateProductCodes(0) & CDbl(Styleno) + Quantity
-                            If arrAlternateProduct(0) = "" Then
-                                arrAlternateProduct(0) = "0" & "/"
+                            datatbl.Rows(RowIndx).Item("Size4") = QtyParts(0) & CDbl(QtyRight) + Quantity
+                            If AmtParts(0) = "" Then
+                                AmtParts(0) = "0" & "/"
                             Else
-                                arrAlternateProduct(0) = arrAlternateProduct(0) & "/"
+                                AmtParts(0) = AmtParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size4") = arrAlternateProduct(0) & Amt
+                            datatbl.Rows(RowIndx + 1).Item("Size4") = AmtParts(0) & Amt
                         End If
 
                     ElseIf SizeDesc = "46" Or SizeDesc = "36" Or SizeDesc = "95" Or SizeDesc = "XXL" Then
                         ' Size5 holds 46 or 95 on the left and 36 or XXL on the right.
-                        strsize1 = IIf(Not datatbl.Rows(RowIndx).Item("Size5") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size5"), 0)
+                        QtyCell = IIf(Not datatbl.Rows(RowIndx).Item("Size5") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size5"), 0)
 
-                        arrAlternateProductCodes = strsize1.Split("/")
-                        sizear6 = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size5") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size5"), 0)
+                        QtyParts = QtyCell.Split("/")
+                        AmtRight = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size5") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size5"), 0)
 
-                        arrAlternateProduct = sizear6.Split("/")
-                        If arrAlternateProductCodes.Count = 1 Then
-                            Styleno = 0
+                        AmtParts = AmtRight.Split("/")
+                        If QtyParts.Count = 1 Then
+                            QtyRight = 0
                         Else
-                            Styleno = arrAlternateProductCodes(1)
+                            QtyRight = QtyParts(1)
                         End If
-                        If arrAlternateProduct.Count = 1 Then
-                            sizear6 = 0
+                        If AmtParts.Count = 1 Then
+                            AmtRight = 0
                         Else
-                            sizear6 = arrAlternateProduct(1)
+                            AmtRight = AmtParts(1)
                         End If
                         If SizeDesc = "46" Or SizeDesc = "95" Then
-                            If CDbl(Styleno) = 0 Then
-                                Styleno = "/0"
+                            If CDbl(QtyRight) = 0 Then
+                                QtyRight = "/0"
                             Else
-                                Styleno = "/" & Styleno
+                                QtyRight = "/" & QtyRight
 
                             End If
-                            datatbl.Rows(RowIndx).Item("Size5") = arrAlternateProductCodes(0) + Quantity & Styleno
-                            If CDbl(sizear6) = 0 Then
-                                sizear6 = "/0"
+                            datatbl.Rows(RowIndx).Item("Size5") = QtyParts(0) + Quantity & QtyRight
+                            If CDbl(AmtRight) = 0 Then
+                                AmtRight = "/0"
                             Else
-                                sizear6 = "/" & sizear6
+                                AmtRight = "/" & AmtRight
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size5") = Amt & sizear6
+                            datatbl.Rows(RowIndx + 1).Item("Size5") = Amt & AmtRight
                         Else
-                            If arrAlternateProductCodes(0) = "" Then
-                                arrAlternateProductCodes(0) = "0" & "/"
+                            If QtyParts(0) = "" Then
+                                QtyParts(0) = "0" & "/"
                             Else
-                                arrAlternateProductCodes(0) = arrAlternateProductCodes(0) & "/"
+                                QtyParts(0) = QtyParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx).Item("Size5") = arrAlternateProductCodes(0) & CDbl(Styleno) + Quantity
-                            If arrAlternateProduct(0) = "" Then
-                                arrAlternateProduct(0) = "0" & "/"
+                            datatbl.Rows(RowIndx).Item("Size5") = QtyParts(0) & CDbl(QtyRight) + Quantity
+                            If AmtParts(0) = "" Then
+                                AmtParts(0) = "0" & "/"
                             Else
-                                arrAlternateProduct(0) = arrAlternateProduct(0) & "/"
+                                AmtParts(0) = AmtParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size5") = arrAlternateProduct(0) & Amt
+                            datatbl.Rows(RowIndx + 1).Item("Size5") = AmtParts(0) & Amt
                         End If
 
                     ElseIf SizeDesc = "38" Or SizeDesc = "100" Then
@@ -875,49 +875,49 @@ Public Class PelroNo
                     Else
                         ' Every size not listed above lands in Size1: 75 or 39 on the left, 105 or
                         ' 28 on the right, and anything else as a plain running total.
-                        strsize1 = IIf(Not datatbl.Rows(RowIndx).Item("Size1") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size1"), 0)
-                        arrAlternateProductCodes = strsize1.Split("/")
-                        sizear6 = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size1") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size1"), 0)
-                        arrAlternateProduct = sizear6.Split("/")
+                        QtyCell = IIf(Not datatbl.Rows(RowIndx).Item("Size1") Is DBNull.Value, datatbl.Rows(RowIndx).Item("Size1"), 0)
+                        QtyParts = QtyCell.Split("/")
+                        AmtRight = IIf(Not datatbl.Rows(RowIndx + 1).Item("Size1") Is DBNull.Value, datatbl.Rows(RowIndx + 1).Item("Size1"), 0)
+                        AmtParts = AmtRight.Split("/")
 
-                        If arrAlternateProductCodes.Count = 1 Then
-                            Styleno = 0
+                        If QtyParts.Count = 1 Then
+                            QtyRight = 0
                         Else
-                            Styleno = arrAlternateProductCodes(1)
+                            QtyRight = QtyParts(1)
                         End If
-                        If arrAlternateProduct.Count = 1 Then
-                            sizear6 = 0
+                        If AmtParts.Count = 1 Then
+                            AmtRight = 0
                         Else
-                            sizear6 = arrAlternateProduct(1)
+                            AmtRight = AmtParts(1)
                         End If
                         If SizeDesc = "75" Or SizeDesc = "39" Then
-                            If CDbl(Styleno) = 0 Then
-                                Styleno = "/0"
+                            If CDbl(QtyRight) = 0 Then
+                                QtyRight = "/0"
                             Else
-                                Styleno = "/" & Styleno
+                                QtyRight = "/" & QtyRight
                             End If
-                            datatbl.Rows(RowIndx).Item("Size1") = arrAlternateProductCodes(0) + Quantity & Styleno
-                            If CDbl(sizear6) = 0 Then
-                                sizear6 = "/0"
+                            datatbl.Rows(RowIndx).Item("Size1") = QtyParts(0) + Quantity & QtyRight
+                            If CDbl(AmtRight) = 0 Then
+                                AmtRight = "/0"
                             Else
-                                sizear6 = "/" & sizear6
+                                AmtRight = "/" & AmtRight
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size1") = Amt & sizear6
+                            datatbl.Rows(RowIndx + 1).Item("Size1") = Amt & AmtRight
                         ElseIf SizeDesc = "105" Or SizeDesc = "28" Then
-                            If arrAlternateProductCodes(0) = "" Then
-                                arrAlternateProductCodes(0) = "0" & "/"
+                            If QtyParts(0) = "" Then
+                                QtyParts(0) = "0" & "/"
                             Else
-                                arrAlternateProductCodes(0) = arrAlternateProductCodes(0) & "/"
+                                QtyParts(0) = QtyParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx).Item("Size1") = arrAlternateProductCodes(0) & CDbl(Styleno) + Quantity
-                            If arrAlternateProduct(0) = "" Then
-                                arrAlternateProduct(0) = "0" & "/"
+                            datatbl.Rows(RowIndx).Item("Size1") = QtyParts(0) & CDbl(QtyRight) + Quantity
+                            If AmtParts(0) = "" Then
+                                AmtParts(0) = "0" & "/"
                             Else
-                                arrAlternateProduct(0) = arrAlternateProduct(0) & "/"
+                                AmtParts(0) = AmtParts(0) & "/"
                             End If
-                            datatbl.Rows(RowIndx + 1).Item("Size1") = arrAlternateProduct(0) & Amt
+                            datatbl.Rows(RowIndx + 1).Item("Size1") = AmtParts(0) & Amt
                         Else
-                            datatbl.Rows(RowIndx).Item("Size1") = arrAlternateProductCodes(0) + Quantity
+                            datatbl.Rows(RowIndx).Item("Size1") = QtyParts(0) + Quantity
                             datatbl.Rows(RowIndx + 1).Item("Size1") = Amt
                         End If
 
@@ -1043,8 +1043,8 @@ Public Class PelroNo
 
         Catch ex As Exception
 
-            CheckYN = ex.Message
-            Throw New ApplicationException(CheckYN, ex)
+            ErrorMessage = ex.Message
+            Throw New ApplicationException(ErrorMessage, ex)
 
         Finally
 
